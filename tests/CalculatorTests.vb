@@ -2,7 +2,7 @@ Imports CalculationLib
 Imports Xunit
 
 Public Class CalculatorTests
-    ' Two samples: (age, Mix1 Green Ct, Mix1 Yellow Ct), and the pko1 control's Mix1 Yellow Ct.
+    ' Each sample as (age, Mix1 Green Ct, Mix1 Yellow Ct), and the pko1 control's Mix1 Yellow Ct.
     Private Shared Function Run(pko1YellowCt As Double, ParamArray samples As Double()()) As Calculator.EndResultsData
         Dim data As New Calculator.RunResultsData
         data.Samples = samples.Select(Function(s)
